@@ -60,6 +60,7 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub CorpCheckDeletesOnlyTheFlagsWhenShareFileIsMissing()
+        File.Delete(ShareFile)
         Using key = Registry.LocalMachine.CreateSubKey("SOFTWARE\PLAT")
             For Each name In Flags
                 key.SetValue(name, 1)
