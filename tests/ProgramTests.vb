@@ -86,7 +86,7 @@ Public Class ProgramTests
     <Fact>
     Public Sub AddWritesTheAssociationAndRewritesAChangedCommand()
         Registry.ClassesRoot.DeleteSubKeyTree("txtfile\shell\plat", False)
-        Dim command = "C:\Program Files\Pool Log Analyzer Tool\PLAT.EXE %1"
+        Dim command = """C:\Program Files\Pool Log Analyzer Tool\PLAT.EXE"" ""%1"""
         Run("fileassociation.exe", "Add")
         Using plat = Registry.ClassesRoot.OpenSubKey("txtfile\shell\plat"), cmd = plat.OpenSubKey("command", True)
             Assert.Equal("Analyze with PLAT", plat.GetValue(""))

@@ -3,8 +3,8 @@ Imports Microsoft.Win32
 
 Module Module1
     ''' <summary>
-    ''' The trailing backslash lets PLAT.EXE be appended directly, giving "...\Pool Log Analyzer
-    ''' Tool\PLAT.EXE %1".
+    ''' The trailing backslash lets PLAT.EXE be appended directly, giving ""...\Pool Log Analyzer
+    ''' Tool\PLAT.EXE" "%1"": both are quoted, so paths with spaces stay whole.
     ''' </summary>
     Dim InstallLocation As String = System.Environment.GetEnvironmentVariable("programfiles") & "\Pool Log Analyzer Tool\"
 
@@ -85,8 +85,8 @@ Module Module1
                     exists = True
                     r = r.OpenSubKey("command", True)
                     Dim v As String = CStr(r.GetValue(""))
-                    If v <> InstallLocation & "PLAT.EXE %1" Then
-                        r.SetValue("", InstallLocation & "PLAT.EXE %1")
+                    If v <> """" & InstallLocation & "PLAT.EXE"" ""%1""" Then
+                        r.SetValue("", """" & InstallLocation & "PLAT.EXE"" ""%1""")
                     End If
                 End If
             Next
@@ -94,7 +94,7 @@ Module Module1
             If exists = False Then
                 r.CreateSubKey("command")
                 r = r.OpenSubKey("command", True)
-                r.SetValue("", InstallLocation & "PLAT.EXE %1")
+                r.SetValue("", """" & InstallLocation & "PLAT.EXE"" ""%1""")
                 r.Close()
             End If
 
