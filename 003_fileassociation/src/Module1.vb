@@ -10,10 +10,8 @@ Module Module1
 
     Sub Main()
         
-        Dim t As String
         ' Matching is exact and case-sensitive; any other argument does nothing.
-        t = Command()
-        Select Case t
+        Select Case Command()
             Case ""
                 Exit Sub
             Case "Add"
@@ -65,8 +63,7 @@ Module Module1
                     ' r now points at the plat key, and the command loop below lists its subkeys,
                     ' so this reassignment must happen before that loop.
                     r = r.OpenSubKey("plat", True)
-                    Dim v As String = CStr(r.GetValue(""))
-                    If v <> "Analyze with PLAT" Then
+                    If CStr(r.GetValue("")) <> "Analyze with PLAT" Then
                         r.SetValue("", "Analyze with PLAT")
                     End If
                 End If
@@ -84,8 +81,7 @@ Module Module1
                 If str = "command" Then
                     exists = True
                     r = r.OpenSubKey("command", True)
-                    Dim v As String = CStr(r.GetValue(""))
-                    If v <> """" & InstallLocation & "PLAT.EXE"" ""%1""" Then
+                    If CStr(r.GetValue("")) <> """" & InstallLocation & "PLAT.EXE"" ""%1""" Then
                         r.SetValue("", """" & InstallLocation & "PLAT.EXE"" ""%1""")
                     End If
                 End If
