@@ -3,8 +3,8 @@ Imports Microsoft.Win32
 
 Module Module1
     ''' <summary>
-    ''' The trailing backslash lets PLAT.EXE be appended directly, giving ""...\Pool Log Analyzer
-    ''' Tool\PLAT.EXE" "%1"": both are quoted, so paths with spaces stay whole.
+    ''' The trailing backslash lets PLAT.EXE be appended directly, giving the command
+    ''' "...\Pool Log Analyzer Tool\PLAT.EXE" "%1", both parts quoted so that paths with spaces stay whole.
     ''' </summary>
     Dim InstallLocation As String = System.Environment.GetEnvironmentVariable("programfiles") & "\Pool Log Analyzer Tool\"
 
